@@ -4,7 +4,6 @@ using System.ComponentModel;
 using Act.Framework;
 using Act.UI;
 using System.Runtime.CompilerServices;
-using Act.UI.Sdk;
 using Act.Shared.Collections;
 using System.Windows.Forms;
 using Act.Shared;

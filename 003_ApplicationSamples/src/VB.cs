@@ -8,12 +8,8 @@ using Act.Framework.ComponentModel;
 using Act.Framework.Groups;
 using Act.Framework.Lookups;
 using Act.Framework.Companies;
-using Act.Framework.Queries;
-using Act.Framework.Opportunities;
-using Act.Framework.Notes;
 using Act.UI;
 using Act.Shared.Collections;
-using Act.Framework.Arguments;
 
 
 namespace Application.Samples

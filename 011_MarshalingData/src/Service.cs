@@ -7,6 +7,8 @@ namespace MarshalingData
 {
     public partial class Service : MarshalByRefObject
     {
+        private ActApplication ActApp;
+
         /// <summary>
         /// Derives from MarshalByRefObject so callers in another application domain get a proxy and
         /// each call runs here.
@@ -25,5 +27,8 @@ namespace MarshalingData
                     return "ActApplication is null";
             }
         }
+
+        // The host's service lives as long as the host, not for a lease's five minutes.
+        public override object InitializeLifetimeService() => null;
     }
 }
