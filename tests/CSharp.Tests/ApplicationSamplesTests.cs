@@ -14,11 +14,11 @@ namespace Samples.Tests
         private readonly ActApplication app = Host.Start();
 
         /// <summary>A sample class as its caller sets it up: a logged-on host, and its framework in ACTFM too.</summary>
-        private dynamic Sample(Type type)
+        private dynamic Sample(Type type, ActApplication host = null)
         {
             dynamic sample = Activator.CreateInstance(type);
-            sample.ACTAPP = app;
-            sample.ACTFM = app.ActFramework;
+            sample.ACTAPP = host ?? app;
+            sample.ACTFM = (host ?? app).ActFramework;
             return sample;
         }
 
@@ -113,9 +113,7 @@ namespace Samples.Tests
         public void LookupOnDatabaseWithoutRecordsSaysSo(Type type, string action, string message)
         {
             ActApplication empty = Host.Start(records: "<contact TBL_CONTACT.FULLNAME='Sample User'/>");
-            dynamic sample = Activator.CreateInstance(type);
-            sample.ACTAPP = empty;
-            sample.ACTFM = empty.ActFramework;
+            object sample = Sample(type, empty);
             Assert.Equal(message, Host.Message(() => type.GetMethod(action).Invoke(sample, null)));
             Assert.Equal("Act.UI.IContactDetailView", empty.CurrentViewName);
         }

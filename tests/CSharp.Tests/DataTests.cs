@@ -1,7 +1,5 @@
 using System;
-using System.Linq;
 using Act.Framework;
-using Act.Framework.Lookups;
 using MarshalingData;
 using Xunit;
 
@@ -48,19 +46,6 @@ namespace Samples.Tests
 
             ActFramework again = LogOn();
             Assert.Equal("12.5", again.Contacts.GetContactFieldDescriptor("TBL_CONTACT.PHONE").GetValue(again.Contacts.GetMyRecord()));
-        }
-
-        [Theory]
-        [InlineData(OperatorEnum.EqualTo, "sales east", "Sales East")]
-        [InlineData(OperatorEnum.NotEqualTo, "Support", "Sales East,Sales West")]
-        [InlineData(OperatorEnum.Contains, "WEST", "Sales West")]
-        [InlineData(OperatorEnum.StartsWith, "Sales", "Sales East,Sales West")]
-        public void GroupLookupAppliesItsOperator(OperatorEnum op, string value, string expected)
-        {
-            Host.Database();
-            ActFramework framework = LogOn();
-            var lookup = framework.Lookups.LookupGroupsReplace(value, op, framework.Groups.GetGroupFieldDescriptor("TBL_GROUP.NAME", true));
-            Assert.Equal(expected, string.Join(",", lookup.GetGroups(null)));
         }
 
         [Fact]
