@@ -23,12 +23,15 @@ Public Class ProgramTests
         Environment.SetEnvironmentVariable("MONO_PATH", "/Program Files/ACT/ACT for Win 7")
         Dim before As String() = Directory.GetDirectories("/proc")
         Dim form As New MarshalingData.frmMain()
-        Dim hosts = Directory.GetDirectories("/proc").Except(before).Where(Function(p) File.Exists(p & "/cmdline") AndAlso File.ReadAllText(p & "/cmdline").Contains("act7.exe")).ToList()
+        Dim deadline As Date = Now.AddSeconds(60)
+        Dim hosts As List(Of String)
+        Do ' The started process shows act7.exe in its command line once it has replaced the forked copy of this one.
+            hosts = Directory.GetDirectories("/proc").Except(before).Where(Function(p) File.Exists(p & "/cmdline") AndAlso File.ReadAllText(p & "/cmdline").Contains("act7.exe")).ToList()
+        Loop Until hosts.Any() OrElse Now > deadline
         Try
             Assert.NotEmpty(hosts)
             form.Show()
             Dim label As Control = form.Controls("lblContact")
-            Dim deadline As Date = Now.AddSeconds(60)
             Do
                 CType(form.Controls("btnContact"), Button).PerformClick()
                 Threading.Thread.Sleep(500)
