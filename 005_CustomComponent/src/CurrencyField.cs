@@ -85,9 +85,9 @@ namespace CustomComponent
 				try
 				{
 					Contact C = Manager.Current as Contact;
-					// A parse or write failure is swallowed and isDirty stays true, so a later
-					// call tries again.
-					this.Field.SetValue(C,Decimal.Parse(this.Text,System.Globalization.NumberStyles.Currency,System.Globalization.NumberFormatInfo.CurrentInfo));
+					// A cleared box clears the field. A parse or write failure is swallowed and
+					// isDirty stays true, so a later call tries again.
+					this.Field.SetValue(C,this.Text == "" ? null : (object)Decimal.Parse(this.Text,System.Globalization.NumberStyles.Currency,System.Globalization.NumberFormatInfo.CurrentInfo));
 					isDirty = false;
 				}
 				catch {}
@@ -128,7 +128,10 @@ namespace CustomComponent
 					if(Field.GetValue(C) != null)
 						this.Text = "$" + Decimal.Parse(Field.GetValue(C).ToString(),System.Globalization.NumberStyles.Currency,System.Globalization.NumberFormatInfo.CurrentInfo).ToString();
 					else
+					{
 						this.Text = null;
+						LastGoodValue = 0;
+					}
 					// Text loaded from the contact is not a user edit, so it must not be written
 					// back.
 					isDirty = false;
@@ -142,12 +145,13 @@ namespace CustomComponent
 			isDirty = true;
 			base.BackColor = Color.White;
 
-			// A bare "$" or "$-" is left alone so the user can go on typing digits or a sign after
-			// it.
+			// A bare "$" or "$-", or a trailing decimal point, is left alone so the user can go on
+			// typing digits or a sign after it.
 			if(this.Text != "$" && 
 				this.Text != "$-" && 
 				this.Text != "" && 
-				this.Text != null)
+				this.Text != null &&
+				!this.Text.EndsWith(System.Globalization.NumberFormatInfo.CurrentInfo.CurrencyDecimalSeparator))
 			{
 				// Remember the caret so it can be put back after the text is reformatted; -1
 				// stands for the end of the text.
@@ -274,6 +278,7 @@ namespace CustomComponent
 
 		private void SelectField(object sender, System.EventArgs E)
 		{
+			Control.HandleCreated -= new System.EventHandler(this.SelectField);
 			IContactFieldBoundControl CFBC = Control as IContactFieldBoundControl;
 			ContactFieldDescriptorPickerForm F = new ContactFieldDescriptorPickerForm(CFBC);
 			if (F.ShowDialog() == System.Windows.Forms.DialogResult.OK)
@@ -282,6 +287,7 @@ namespace CustomComponent
 				IDesignerHost host = provider.GetService(typeof(IDesignerHost)) as IDesignerHost;
 				IComponentChangeService changer = provider.GetService(typeof(IComponentChangeService)) as IComponentChangeService;
 			}
+			F.Dispose();
 		}
 	}
 }

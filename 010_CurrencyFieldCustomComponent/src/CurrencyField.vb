@@ -76,9 +76,9 @@ Public Class CurrencyField
                 Try
                 Dim C As Act.Framework.Contacts.Contact
                 C = CType(Manager.Current, Act.Framework.Contacts.Contact)
-                ' A parse failure, such as empty text, is swallowed and leaves isDirty True, so
-                ' the next UpdateValue tries again.
-                Field.SetValue(C, Decimal.Parse(Text, System.Globalization.NumberStyles.Currency))
+                ' Empty text clears the field. A parse failure is swallowed and leaves isDirty
+                ' True, so the next UpdateValue tries again.
+                Field.SetValue(C, If(Text = "", Nothing, CObj(Decimal.Parse(Text, System.Globalization.NumberStyles.Currency))))
                 isDirty = False
                 Catch
                 End Try
@@ -120,6 +120,7 @@ Public Class CurrencyField
                     Me.Text = "$" & Decimal.Parse(Field.GetValue(C).ToString, System.Globalization.NumberStyles.Currency).ToString
                 Else
                     Me.Text = Nothing
+                    LastGoodValue = 0
                 End If
                 ' Cleared after setting Text, because setting Text fires TextChanged, which marks
                 ' the box dirty.
@@ -135,8 +136,9 @@ Public Class CurrencyField
 
         isDirty = True
         MyBase.BackColor = System.Drawing.Color.White
-        ' A lone "$" or "$-" is left alone so a sign can be typed without being parsed to 0.
-        If Not Text = "$" And Not Text = "$-" And Not Text = "" And Not Text = Nothing Then
+        ' A lone "$" or "$-", or a trailing decimal point, is left alone so a sign or the cents
+        ' can be typed without being parsed away.
+        If Not Text = "$" And Not Text = "$-" And Not Text = "" And Not Text = Nothing And Not Text.EndsWith(System.Globalization.NumberFormatInfo.CurrentInfo.CurrencyDecimalSeparator) Then
             Dim Length As Integer = SelectionStart
             ' -1 marks a caret at the end so it stays at the end after reformatting.
             If Length = Me.Text.Length Then Length = -1

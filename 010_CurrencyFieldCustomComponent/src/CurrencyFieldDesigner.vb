@@ -17,6 +17,7 @@ Public Class CurrencyFieldDesigner
     End Sub
 
     Private Sub SelectField(ByVal sender As Object, ByVal E As System.EventArgs)
+        RemoveHandler Control.HandleCreated, AddressOf Me.SelectField
         Dim I As Act.Framework.ComponentModel.IContactFieldBoundControl = CType(Control, Act.Framework.ComponentModel.IContactFieldBoundControl)
         Dim PickerForm As New Act.Framework.ComponentModel.ContactFieldDescriptorPickerForm(I)
 
@@ -31,6 +32,7 @@ Public Class CurrencyFieldDesigner
             SourceChanger = CType(SP.GetService(GetType(System.ComponentModel.Design.IComponentChangeService)), System.ComponentModel.Design.IComponentChangeService)
 
         End If
+        PickerForm.Dispose()
     End Sub
 
 End Class

@@ -38,6 +38,8 @@ namespace Samples.Tests
             Assert.Equal("$-250", field.Text);
             Position.Position = 2;
             Assert.Equal("", field.Text);
+            field.Text = "x";
+            Assert.Equal("$0.00", field.Text);
         }
 
         [Theory]
@@ -45,6 +47,7 @@ namespace Samples.Tests
         [InlineData("12", "$12", "LightBlue")]
         [InlineData("0", "$0.00", "White")]
         [InlineData("$12x", "$1234.5", "LightBlue")]
+        [InlineData("$12.", "$12.", "White")]
         public void FormatsAndColoursTypedAmount(string typed, string shown, string colour)
         {
             field.Text = typed;
@@ -60,6 +63,9 @@ namespace Samples.Tests
             field.Text = "-12";
             field.UpdateValue();
             Assert.Equal("-12", Balance(0));
+            field.Text = "";
+            field.UpdateValue();
+            Assert.Null(Balance(0));
         }
 
         [Fact]

@@ -30,6 +30,8 @@ Public Class CurrencyFieldTests
         Assert.Equal("$-250", field.Text)
         form.BindingContext(list.ContactList).Position = 2
         Assert.Equal("", field.Text)
+        field.Text = "x"
+        Assert.Equal("$0.00", field.Text)
     End Sub
 
     <Theory>
@@ -37,6 +39,7 @@ Public Class CurrencyFieldTests
     <InlineData("12", "$12", "LightBlue")>
     <InlineData("0", "$0.00", "White")>
     <InlineData("$12x", "$1234.5", "LightBlue")>
+    <InlineData("$12.", "$12.", "White")>
     Public Sub FormatsAndColoursTypedAmount(ByVal typed As String, ByVal shown As String, ByVal colour As String)
         field.Text = typed
         Assert.Equal(shown, field.Text)
@@ -50,6 +53,9 @@ Public Class CurrencyFieldTests
         field.Text = "-12"
         field.UpdateValue()
         Assert.Equal("-12", Balance(0))
+        field.Text = ""
+        field.UpdateValue()
+        Assert.Null(Balance(0))
     End Sub
 
     <Fact>
