@@ -52,9 +52,9 @@ namespace Application.Samples
 			// Seeded from the current second (0 to 59), so calls made within the same second start
 			// the same sequence and pick the same index.
 			Random rnd = new Random(DateTime.Now.Second);
-			// Next(n) returns a value from 0 to n-1; with 10 contacts, Next(9) gives an index from
-			// 0 to 8.
-			Contact C = CL[rnd.Next(CL.Count - 1)];
+			// Next(n) returns a value from 0 to n-1; with 10 contacts, Next(10) gives an index from
+			// 0 to 9.
+			Contact C = CL[rnd.Next(CL.Count)];
 			ACTAPP.UIContactManager.ShowContact(C);
 		}
 
@@ -100,7 +100,7 @@ namespace Application.Samples
 			else
 			{
 				Random rnd = new Random(DateTime.Now.Second);
-				G = GL[rnd.Next(GL.Count - 1)];
+				G = GL[rnd.Next(GL.Count)];
 				ACTAPP.UILookupManager.LookupGroupOpportunities(G);
 			}
 		}
@@ -116,7 +116,7 @@ namespace Application.Samples
 			else
 			{
 				Random rnd = new Random(DateTime.Now.Second);
-				G = GL[rnd.Next(GL.Count - 1)];
+				G = GL[rnd.Next(GL.Count)];
 				ACTAPP.UILookupManager.LookupGroup(G);
 			}
 		}
@@ -138,9 +138,14 @@ namespace Application.Samples
 			Group G;
 
 			GL = ACTAPP.ActFramework.Groups.GetGroups(null);
-			Random rnd = new Random(DateTime.Now.Second);
-			G = GL[rnd.Next(GL.Count - 1)];
-			ACTAPP.UIGroupManager.ShowGroup(G);
+			if (GL.Count == 0)
+				MessageBox.Show("There are no Groups in the current database.");
+			else
+			{
+				Random rnd = new Random(DateTime.Now.Second);
+				G = GL[rnd.Next(GL.Count)];
+				ACTAPP.UIGroupManager.ShowGroup(G);
+			}
 		}
 
 		[Category("Views\\CompanyDetailView")]
@@ -174,7 +179,7 @@ namespace Application.Samples
 			else
 			{
 				Random rnd = new Random(DateTime.Now.Second);
-				C = CL[rnd.Next(CL.Count - 1)];
+				C = CL[rnd.Next(CL.Count)];
 				ACTAPP.UILookupManager.LookupCompany(C);
 			}
 		}
@@ -201,7 +206,7 @@ namespace Application.Samples
 			else
 			{
 				Random rnd = new Random(DateTime.Now.Second);
-				C = CL[rnd.Next(CL.Count - 1)];
+				C = CL[rnd.Next(CL.Count)];
 				ACTAPP.UILookupManager.LookupCompanyOpportunities(C);
 			}
 		}
@@ -215,7 +220,7 @@ namespace Application.Samples
 			else
 			{
 				Random rnd = new Random(DateTime.Now.Second);
-				Company C = CL[rnd.Next(CL.Count - 1)];
+				Company C = CL[rnd.Next(CL.Count)];
 				ACTAPP.UICompanyManager.ShowCompany(C);
 			}
 		}

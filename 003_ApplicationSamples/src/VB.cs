@@ -69,7 +69,7 @@ namespace Application.Samples
             rndNumber = new System.Random(DateTime.Now.Second);
             // The seed is the current second, so it is one of only 60 values and the same second
             // gives the same pick.
-            Contact = Contacts[rndNumber.Next(Contacts.Count - 1)];
+            Contact = Contacts[rndNumber.Next(Contacts.Count)];
             ACTAPP.UIContactManager.ShowContact(Contact);
         }
 #endregion
@@ -110,7 +110,7 @@ namespace Application.Samples
             else
             {
                 System.Random rndNumber = new System.Random(DateTime.Now.Second);
-                Group Group = lst[rndNumber.Next(lst.Count - 1)];
+                Group Group = lst[rndNumber.Next(lst.Count)];
                 ACTAPP.UILookupManager.LookupGroup(Group);
             }
         }
@@ -131,10 +131,17 @@ namespace Application.Samples
             Act.Framework.Groups.GroupList Groups = ACTAPP.ActFramework.Groups.GetGroups(null);
             Act.Framework.Groups.Group Group;
             System.Random rndNumber;
-            rndNumber = new System.Random();
-            rndNumber = new System.Random(DateTime.Now.Second);
-            Group = Groups[rndNumber.Next(Groups.Count - 1)];
-            ACTAPP.UIGroupManager.ShowGroup(Group);
+            if (Groups.Count == 0)
+            {
+                Interaction.MsgBox("There are no Groups in the current database");
+            }
+            else
+            {
+                rndNumber = new System.Random();
+                rndNumber = new System.Random(DateTime.Now.Second);
+                Group = Groups[rndNumber.Next(Groups.Count)];
+                ACTAPP.UIGroupManager.ShowGroup(Group);
+            }
         }
 #endregion
 //===========================================================================
@@ -153,10 +160,17 @@ namespace Application.Samples
             Act.Framework.Companies.Company Company;
             System.Random rndNumber;
             Companies = ACTAPP.ActFramework.Companies.GetCompanies(null);
-            rndNumber = new System.Random();
-            rndNumber = new System.Random(DateTime.Now.Second);
-            Company = Companies[rndNumber.Next(Companies.Count - 1)];
-            ACTAPP.UICompanyManager.ShowCompany(Company);
+            if (Companies.Count == 0)
+            {
+                Interaction.MsgBox("There are no Companies in the current database");
+            }
+            else
+            {
+                rndNumber = new System.Random();
+                rndNumber = new System.Random(DateTime.Now.Second);
+                Company = Companies[rndNumber.Next(Companies.Count)];
+                ACTAPP.UICompanyManager.ShowCompany(Company);
+            }
         }
 #endregion
 //===========================================================================

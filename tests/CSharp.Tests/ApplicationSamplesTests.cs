@@ -110,6 +110,9 @@ namespace Samples.Tests
         [InlineData(typeof(CSharp), "LookupGroupOpportunities", "There are no Groups in the current database.")]
         [InlineData(typeof(CSharp), "LookupCompany", "There are no companies in the current database.")]
         [InlineData(typeof(CSharp), "LookupCompanyOpportunities", "There are no companies in the current database.")]
+        [InlineData(typeof(CSharp), "ShowASpecificGroup", "There are no Groups in the current database.")]
+        [InlineData(typeof(VB), "ShowASpecificGroup", "There are no Groups in the current database")]
+        [InlineData(typeof(VB), "ShowASpecificCompany", "There are no Companies in the current database")]
         public void LookupOnDatabaseWithoutRecordsSaysSo(Type type, string action, string message)
         {
             ActApplication empty = Host.Start(records: "<contact TBL_CONTACT.FULLNAME='Sample User'/>");
