@@ -58,10 +58,11 @@ namespace CS_App_Simple01
 		{
 			//Add your plug-in code here that runs before a logoff event
             RemoveMenuItem("act-ui://com.act/application/menu/tools/Test");
+            ActApp.ActFramework.Database.BeforeDatabaseLock -= new Act.Framework.Database.DatabaseLockHandler(BeforeDatabaseLock);
 		}
 
         /// <summary>
-        /// Subscribed on every logon and never unsubscribed, so it can be attached more than once.
+        /// Subscribed on every logon and unsubscribed before every logoff.
         /// </summary>
         public void BeforeDatabaseLock(object obj, Act.Framework.Database.DatabaseLockInformation LockInfo)
         {

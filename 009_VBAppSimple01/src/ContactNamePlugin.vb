@@ -79,6 +79,8 @@ Public Class ContactNamePlugin
 
         ' 1. Cleanup the menu items.
         RemoveMenuItem("act-ui://com.act/application/menu/tools/Test")
+        ' 2. Cleanup the event handlers.
+        RemoveHandler ActApp.ActFramework.Database.BeforeDatabaseLock, AddressOf ActApp_BeforeDatabaseLock
 
     End Sub
 
