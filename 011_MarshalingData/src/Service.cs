@@ -1,11 +1,9 @@
 using Act.UI;
-using Microsoft.VisualBasic;
 using System;
-using System.Data.Common;
 
 namespace MarshalingData
 {
-    public partial class Service : MarshalByRefObject
+    public class Service : MarshalByRefObject
     {
         private ActApplication ActApp;
 
@@ -21,7 +19,7 @@ namespace MarshalingData
             get
             {
                 // Only the host reference is checked here.
-                if (ActApp is object)
+                if (ActApp != null)
                     return ActApp.ApplicationState.CurrentContact.FullName;
                 else
                     return "ActApplication is null";
