@@ -62,36 +62,36 @@ namespace Add_a_Tab
             // load.
             if (tabCreated == false)
             {
-                TabPage atps = new TabPage();
-                atps.Text = "Custom Tab";
+                TabPage customTabPage = new TabPage();
+                customTabPage.Text = "Custom Tab";
 
-                Label lbls = new Label();
-                TextBox txts = new TextBox();
+                Label customLabel = new Label();
+                TextBox customTextBox = new TextBox();
 
                 // This font is made on every call, and only the label uses it.
                 Font font = new Font("Tahoma", 8, FontStyle.Bold);
 
-                atps.BackColor = Color.Honeydew;
+                customTabPage.BackColor = Color.Honeydew;
 
-                lbls.Location = new Point(8, 23);
-                lbls.Text = "label";
-                lbls.Size = new Size(75, 30);
-                lbls.Font = font;
-                lbls.Visible = true;
+                customLabel.Location = new Point(8, 23);
+                customLabel.Text = "label";
+                customLabel.Size = new Size(75, 30);
+                customLabel.Font = font;
+                customLabel.Visible = true;
 
-                txts.Location = new Point(95, 21);
-                txts.Size = new Size(175, 30);
-                txts.Visible = true;
+                customTextBox.Location = new Point(95, 21);
+                customTextBox.Size = new Size(175, 30);
+                customTextBox.Visible = true;
 
-                atps.Controls.Add(lbls);
-                atps.Controls.Add(txts);
-                atps.Focus();
+                customTabPage.Controls.Add(customLabel);
+                customTabPage.Controls.Add(customTextBox);
+                customTabPage.Focus();
 
                 // Only the contact detail view gets the tab; any other view builds the page and
                 // drops it, leaving tabCreated false so a later load can try again.
                 if (this.ActApp.CurrentViewName == "Act.UI.IContactDetailView")
                 {
-                    this.ActApp.UILayoutDesignerManager.AddTabToCurrentLayout(atps);
+                    this.ActApp.UILayoutDesignerManager.AddTabToCurrentLayout(customTabPage);
 
                     // Set only after the tab is added.
                     this.tabCreated = true;

@@ -26,13 +26,13 @@ Public Class Form1
 
         Dim fd As Act.Framework.Contacts.ContactFieldDescriptor
         Dim MyRecord As Act.Framework.Contacts.Contact
-        Dim LastItem As String
+        Dim FullName As String
         ' Must run after LoginToACTDatabase, because the record returned belongs to the user
         ' logged on there.
         MyRecord = ActFwk.Contacts.GetMyRecord
         fd = ActFwk.Contacts.GetContactFieldDescriptor("TBL_CONTACT.FULLNAME", True)
-        LastItem = fd.GetValue(MyRecord).ToString
-        MessageBox.Show(LastItem)
+        FullName = fd.GetValue(MyRecord).ToString
+        MessageBox.Show(FullName)
 
         ' Closes the session opened at the start of this handler, so each click logs on again with
         ' the same framework object.

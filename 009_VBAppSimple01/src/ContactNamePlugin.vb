@@ -159,8 +159,8 @@ Public Class ContactNamePlugin
         ' Get the name of the current contact, and show it in a message box:
 
         ' 1. Get the ActContact from the current state context.
-        Dim GetContact As Act.Framework.Contacts.Contact
-        GetContact = ActApp.ApplicationState.CurrentContact
+        Dim CurrentContact As Act.Framework.Contacts.Contact
+        CurrentContact = ActApp.ApplicationState.CurrentContact
 
         ' 2. Use the GetContactFieldDescriptor method, to get a ContactFieldDescrptor for the FullName field.
         Dim CFD_FullName As Act.Framework.Contacts.ContactFieldDescriptor
@@ -168,7 +168,7 @@ Public Class ContactNamePlugin
 
         ' 3. Let's get the value of the field, using the CFD just created for an ActContact.
         Dim ContactFullName As Object
-        ContactFullName = CFD_FullName.GetValue(GetContact)
+        ContactFullName = CFD_FullName.GetValue(CurrentContact)
 
         ' 4. Check to see if the field is empty, else pop a messagebox.
         Try

@@ -139,9 +139,9 @@ Public Class CurrencyField
         ' A lone "$" or "$-", or a trailing decimal point, is left alone so a sign or the cents
         ' can be typed without being parsed away.
         If Not Text = "$" And Not Text = "$-" And Not Text = "" And Not Text = Nothing And Not Text.EndsWith(System.Globalization.NumberFormatInfo.CurrentInfo.CurrencyDecimalSeparator) Then
-            Dim Length As Integer = SelectionStart
+            Dim Location As Integer = SelectionStart
             ' -1 marks a caret at the end so it stays at the end after reformatting.
-            If Length = Me.Text.Length Then Length = -1
+            If Location = Me.Text.Length Then Location = -1
             ' Detached so the Text assignments below do not re-enter this handler.
             RemoveHandler TextChanged, AddressOf Me.CurrencyField_TextChanged
             Dim D As Decimal = GetDecimal()
@@ -149,12 +149,12 @@ Public Class CurrencyField
             ' For nonzero values SetColor replaces the "C" text; for example, -5 becomes "$-5" on
             ' pink.
             SetColor(D)
-            If Length = -1 Then
+            If Location = -1 Then
                 Me.Select(Me.Text.Length, 0)
             Else
                 Try
                     ' Select throws on a negative start when the caret was at 0, hence the Try.
-                    Me.Select(Length - 1, 0)
+                    Me.Select(Location - 1, 0)
                 Catch
                 End Try
             End If

@@ -18,8 +18,8 @@ Public Class CurrencyFieldDesigner
 
     Private Sub SelectField(ByVal sender As Object, ByVal E As System.EventArgs)
         RemoveHandler Control.HandleCreated, AddressOf Me.SelectField
-        Dim I As Act.Framework.ComponentModel.IContactFieldBoundControl = CType(Control, Act.Framework.ComponentModel.IContactFieldBoundControl)
-        Dim PickerForm As New Act.Framework.ComponentModel.ContactFieldDescriptorPickerForm(I)
+        Dim BoundControl As Act.Framework.ComponentModel.IContactFieldBoundControl = CType(Control, Act.Framework.ComponentModel.IContactFieldBoundControl)
+        Dim PickerForm As New Act.Framework.ComponentModel.ContactFieldDescriptorPickerForm(BoundControl)
 
         If PickerForm.ShowDialog() = DialogResult.OK Then
             Dim SourceChanger As System.ComponentModel.Design.IComponentChangeService
