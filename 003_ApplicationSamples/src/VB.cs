@@ -65,7 +65,6 @@ namespace Application.Samples
             Act.Framework.Contacts.Contact Contact;
             System.Random rndNumber;
             Contacts = ACTAPP.ActFramework.Contacts.GetContacts(null);
-            rndNumber = new System.Random();
             rndNumber = new System.Random(DateTime.Now.Second);
             // The seed is the current second, so it is one of only 60 values and the same second
             // gives the same pick.
@@ -137,7 +136,6 @@ namespace Application.Samples
             }
             else
             {
-                rndNumber = new System.Random();
                 rndNumber = new System.Random(DateTime.Now.Second);
                 Group = Groups[rndNumber.Next(Groups.Count)];
                 ACTAPP.UIGroupManager.ShowGroup(Group);
@@ -166,7 +164,6 @@ namespace Application.Samples
             }
             else
             {
-                rndNumber = new System.Random();
                 rndNumber = new System.Random(DateTime.Now.Second);
                 Company = Companies[rndNumber.Next(Companies.Count)];
                 ACTAPP.UICompanyManager.ShowCompany(Company);

@@ -91,7 +91,7 @@ namespace CS_App_Simple01
             // Make sure the new button has a event associated with it
             // Note: If you are getting a binary incompatibility error, then remove the existig reference to the 
             // Act.UI API and readd the reference.
-            ActApp.RegisterCommand(urn, new CommandHandler(Handler.Invoke));
+            ActApp.RegisterCommand(urn, Handler);
 
             // Add the new custom MenuItem to the Tools Menu
             MenuContainer.AddSubItem(MenuButton);

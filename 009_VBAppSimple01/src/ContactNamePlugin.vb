@@ -143,7 +143,7 @@ Public Class ContactNamePlugin
     Public Sub RemoveMenuItem(ByVal urn As String)
         ' Both the command registration and the menu control are removed, undoing the two
         ' steps AddMenuItem took.
-        ActApp.RevokeCommand(CType(urn, String))
+        ActApp.RevokeCommand(urn)
 
         Dim oldControl As CommandBarControl = ActApp.Explorer.CommandBarCollection("Connected Menus").ControlCollection(urn)
         ActApp.Explorer.CommandBarCollection("Connected Menus").ControlCollection(GetParentControlURN(urn)).RemoveSubItem(oldControl)
