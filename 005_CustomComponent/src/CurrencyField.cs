@@ -160,7 +160,7 @@ namespace CustomComponent
 				if(Location == Text.Length) 
 					Location = -1;
 				// Detach this handler while the text is rewritten, or setting Text below would
-				// re-enter it; line 162 reattaches it.
+				// re-enter it; the end of this block reattaches it.
 				this.TextChanged -= new System.EventHandler(this.CurrencyField_TextChanged);
 				decimal Value = GetDecimal();
 				this.Text = Value.ToString("C");
